@@ -146,8 +146,7 @@ Module modFunctions
         'Strip off terminate characters
         Dim iEnd As Integer
         iEnd = InStr(pString, vbNullChar) 'Locate position of terminating character
-        ' A terminator in the first position is not stripped; the whole string is returned.
-        If iEnd > 1 Then 'Found one, strip everything after terminator off by returning everthing before it
+        If iEnd > 0 Then 'Found one, strip everything after terminator off by returning everthing before it
             FixStr = Mid(pString, 1, iEnd - 1) 'Return everthing before terminator
         Else
             FixStr = pString 'Just return back the string, no terminator found
