@@ -1,0 +1,1 @@
+CREATE TABLE LevelList (Name nvarchar(32), Level int, ClassName nvarchar(32), Flag int);
