@@ -94,7 +94,7 @@ Public Class frmMain
         strData = Nothing
 
         ' init
-        connectionString = "Server=" & strIP & ",1433;Network Library=DBMSSOCN;Database=SodDb;UID=" & strUser & ";PWD=" & strPassword & ";"
+        connectionString = "Server=tcp:" & strIP & ",1433;Database=SodDb;UID=" & strUser & ";PWD=" & strPassword & ";"
         objConn = New SqlConnection(connectionString)
         objConn.Open()
 
