@@ -56,21 +56,18 @@ Module SqlServer
                             Execute(db, Encoding.Unicode.GetString(body, skip, body.Length - skip), New Dictionary(Of String, Object), reply, &HFD)
                         Case &H3 ' RPC sp_executesql: statement, declarations, then the values by name
                             Dim position = BitConverter.ToInt32(body, 0) + 6
-                            Dim values As New List(Of KeyValuePair(Of String, Object))
+                            Dim statement As String = Nothing
+                            Dim parameters As New Dictionary(Of String, Object)
                             While position < body.Length
                                 Dim name = Encoding.Unicode.GetString(body, position + 1, body(position) * 2)
                                 position += 1 + body(position) * 2 + 1 + 1 + 2 + 5 ' name, status, NVARCHAR, maximum, collation
                                 Dim length As Integer = BitConverter.ToUInt16(body, position)
                                 Dim value As Object = DBNull.Value
                                 If length <> &HFFFF Then value = Encoding.Unicode.GetString(body, position + 2, length) Else length = 0
-                                values.Add(New KeyValuePair(Of String, Object)(name, value))
+                                If statement Is Nothing Then statement = value Else If name <> "" Then parameters(name) = value
                                 position += 2 + length
                             End While
-                            Dim parameters As New Dictionary(Of String, Object)
-                            For Each parameter In values.Skip(2)
-                                parameters(parameter.Key) = parameter.Value
-                            Next
-                            Execute(db, values(0).Value, parameters, reply, &HFF)
+                            Execute(db, statement, parameters, reply, &HFF)
                             reply.Write(New Byte() {&H79, 0, 0, 0, 0})
                             Done(reply, &HFE, 0, 0)
                     End Select
