@@ -236,7 +236,7 @@ OHCRAP:
             objReader2.Close()
             objConn2.Close()
         Catch ex As Exception
-
+            If Not objConn2 Is Nothing Then objConn2.Close()
         End Try
     End Sub
 
@@ -274,9 +274,8 @@ OHCRAP:
         If objReader2.Read Then
             GetClanPoint = objReader2.GetInt32(0)
         Else
-            ' CInt("") throws, so a clan with no CL row raises an exception instead of returning a
-            ' number.
-            GetClanPoint = CInt("")
+            ' A clan with no CL row has no points.
+            GetClanPoint = 0
         End If
 
         objReader2.Close()

@@ -13,17 +13,19 @@ Module modFunctions
     Public Function RemoveFile(ByRef strFilePath As String)
         If FileExists(strFilePath) Then File.Delete(strFilePath) 'Delete file if it exists
     End Function
-    Public Function SaveData(ByRef pFileName As String, ByRef pData As String)
+    Public Function SaveData(ByRef pFileName As String, ByRef pData As String) As Boolean
         Dim hFile As Integer
         hFile = FreeFile() 'Reserve a free file pointer for our current file
         Try
             ' Binary mode writes the string's characters only, with no length prefix.
+            RemoveFile(pFileName) 'Delete the old file first, binary mode does not cut it to the new length
             FileOpen(hFile, pFileName, OpenMode.Binary) 'Open or create file in binary mode (so characters does not need to be sequential)
             FilePut(hFile, pData) 'Put our data into the file
             FileClose(hFile) 'Close the file
-        Catch ex As Exception 'An error has occured, its likely the file has gone missing or cant be created, close the file and return nothing so it wont interfere anything else
+            SaveData = True 'Saved
+        Catch ex As Exception 'An error has occured, its likely the file cant be created or written, close the file and return False so the caller can tell
             FileClose(hFile)
-            Return Nothing
+            Return False
         End Try
     End Function
     Public Function LoadData(ByRef pFileName As String) As String

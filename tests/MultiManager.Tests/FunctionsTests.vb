@@ -24,7 +24,11 @@ Public Class FunctionsTests
     End Sub
 
     <Fact>
-    Public Sub LoadDataOfMissingFileIsNothing()
-        Assert.Null(LoadData(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())))
+    Public Sub SaveDataReplacesTheFileAndLoadDataOfMissingFileIsNothing()
+        Dim fileName = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
+        Assert.Null(LoadData(fileName))
+        SaveData(fileName, "abcdef")
+        SaveData(fileName, "ab")
+        Assert.Equal("ab", LoadData(fileName))
     End Sub
 End Class
