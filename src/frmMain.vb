@@ -63,12 +63,12 @@ Public Class frmMain
         If Not bOn Then Exit Sub
 
         Dim i As Integer
-        Dim iSearchBegin As Integer
-        Dim iSearchEnd As Integer
-        Dim iLevelBegin As Integer
-        Dim iLevelEnd As Integer
         Dim iClassBegin As Integer
-        Dim iClassEnd As Integer
+        Dim iClassLength As Integer
+        Dim iNameBegin As Integer
+        Dim iNameLength As Integer
+        Dim iLevelBegin As Integer
+        Dim iLevelLength As Integer
 
         Dim strTemp As String
         Dim strData As String
@@ -84,9 +84,9 @@ Public Class frmMain
         Dim strTemp2 As String
 
         ' defaults
-        iSearchBegin = 197 : iSearchEnd = 4
-        iLevelBegin = 17 : iLevelEnd = 32
-        iClassBegin = 201 : iClassEnd = 4
+        iClassBegin = 197 : iClassLength = 4
+        iNameBegin = 17 : iNameLength = 32
+        iLevelBegin = 201 : iLevelLength = 4
 
         ' variables
         Direc = Nothing
@@ -137,16 +137,16 @@ Public Class frmMain
                     strData = LoadData(strFileName)
                     ' Name field: 32 characters starting at position 17 (1-based), that is
                     ' characters 17 through 48.
-                    strTemp2 = Mid(strData, iLevelBegin, iLevelEnd)
+                    strTemp2 = Mid(strData, iNameBegin, iNameLength)
                     strTempName = FixStr(strTemp2)
 
                     ' Level
-                    strTemp2 = Mid(strData, iClassBegin, iClassEnd)
+                    strTemp2 = Mid(strData, iLevelBegin, iLevelLength)
                     strTemp = ToHex(strTemp2)
                     strLevel = CStr(CInt(HexToDec(strTemp)))
 
                     ' Class
-                    strTemp = Mid(strData, iSearchBegin, iSearchEnd)
+                    strTemp = Mid(strData, iClassBegin, iClassLength)
                     strTemp2 = ToHex(strTemp)
                     strType = CStr(CInt(HexToDec(strTemp2)))
 
