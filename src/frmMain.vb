@@ -150,9 +150,9 @@ Public Class frmMain
                     strTemp2 = ToHex(strTemp)
                     strType = CStr(CInt(HexToDec(strTemp2)))
 
-                    ' OHCRAP sits at the end of the file loop, so this skips the current file and
+                    ' NextFile sits at the end of the file loop, so this skips the current file and
                     ' moves on to the next one.
-                    If strTempName = "" Or strLevel = "" Or strType = "" Then GoTo OHCRAP
+                    If strTempName = "" Or strLevel = "" Or strType = "" Then GoTo NextFile
                     ' Shows the file being processed. Refresh repaints right away because the
                     ' whole scan runs on the UI thread.
                     lblCIDX.Text = GetFileName(f.Current)
@@ -177,7 +177,7 @@ Public Class frmMain
 
                     ' for errors
 
-OHCRAP:
+NextFile:
                 End While
             End While
         End If
