@@ -42,7 +42,7 @@ Public Class frmMain
             strSettingsData = LoadData(strSettingsPath)
             If strSettingsData <> "" Then
                 ' Extended settings
-                CIDX = CInt("&H" & Hex(Asc(Mid(strSettingsData, 5, 1))))
+                CIDX = Asc(Mid(strSettingsData, 5, 1))
                 lblCIDX.Text = CStr(CIDX)
             Else
                 ' Defaults
@@ -143,12 +143,12 @@ Public Class frmMain
                     ' Level
                     strTemp2 = Mid(strData, iLevelBegin, iLevelLength)
                     strTemp = ToHex(strTemp2)
-                    strLevel = CStr(CInt(HexToDec(strTemp)))
+                    strLevel = CStr(HexToDec(strTemp))
 
                     ' Class
                     strTemp = Mid(strData, iClassBegin, iClassLength)
                     strTemp2 = ToHex(strTemp)
-                    strType = CStr(CInt(HexToDec(strTemp2)))
+                    strType = CStr(HexToDec(strTemp2))
 
                     ' NextFile sits at the end of the file loop, so this skips the current file and
                     ' moves on to the next one.

@@ -126,7 +126,7 @@ Module modFunctions
             b = 255 - b
             c = 255 - c
             d = 255 - d
-            HexToDec = CInt("-" & CStr(a)) - (b * 256) - (c * 256 * 256) - (d * 256 * 256 * 256) - 1
+            HexToDec = -a - (b * 256) - (c * 256 * 256) - (d * 256 * 256 * 256) - 1
         End Try
     End Function
     Public Function ToHex(ByRef strInput As String) As String
