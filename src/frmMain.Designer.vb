@@ -45,7 +45,7 @@ Partial Class frmMain
         Me.txtPath.Name = "txtPath"
         Me.txtPath.Size = New System.Drawing.Size(208, 20)
         Me.txtPath.TabIndex = 0
-        Me.txtPath.Text = "C:\PT-Server\DataServer\userdata\" & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0)
+        Me.txtPath.Text = "C:\PT-Server\DataServer\userdata\"
         '
         'txtIP
         '
@@ -53,7 +53,7 @@ Partial Class frmMain
         Me.txtIP.Name = "txtIP"
         Me.txtIP.Size = New System.Drawing.Size(192, 20)
         Me.txtIP.TabIndex = 1
-        Me.txtIP.Text = "127.0.0.1" & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0)
+        Me.txtIP.Text = "127.0.0.1"
         '
         'txtUser
         '
@@ -61,7 +61,7 @@ Partial Class frmMain
         Me.txtUser.Name = "txtUser"
         Me.txtUser.Size = New System.Drawing.Size(192, 20)
         Me.txtUser.TabIndex = 3
-        Me.txtUser.Text = "sa" & Chr(0) & Chr(0) & Chr(0) & Chr(0)
+        Me.txtUser.Text = "sa"
         '
         'txtPassword
         '
