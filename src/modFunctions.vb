@@ -114,7 +114,7 @@ Module modFunctions
         a = "&H" & Mid(strInput, 1, 2) 'Least significant byte
         b = "&H" & Mid(strInput, 4, 2) 'Second byte
         c = "&H" & Mid(strInput, 7, 2) 'Third byte
-        ' Input is four space-separated byte pairs, least significant first. The arithmetic is
+        ' Input is four byte pairs as ToHex gives them, least significant first. The arithmetic is
         ' Integer, so a top byte of 128 or more overflows and the Catch path runs instead.
         d = "&H" & Mid(strInput, 10, 2) 'Most significant byte
         Try
